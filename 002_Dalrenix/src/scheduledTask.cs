@@ -488,10 +488,10 @@ namespace Dalrenix
 		/// <returns>ITaskService Object.</returns>
 		public static ITaskService TaskService()
 		{
-			// Each call creates a fresh Task Scheduler service COM object from its class id and
-			// connects it. Nothing is cached, so every public method here opens its own
-			// connection, and CreateUpdateTask opens two.
-			ITaskService taskService = (ITaskService)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("0F87369F-A4E5-4CFC-BD3E-73E6154572DD")));
+			// Each call creates a fresh Task Scheduler service object of the class
+			// TaskSchedulerClass and connects it. Nothing is cached, so every public method here
+			// opens its own connection, and CreateUpdateTask opens two.
+			ITaskService taskService = new TaskSchedulerClass();
 			// Passing Missing.Value for all four arguments connects to the local computer under
 			// the current user's credentials.
 			taskService.Connect(RuntimeHelpers.GetObjectValue(Missing.Value), RuntimeHelpers.GetObjectValue(Missing.Value), RuntimeHelpers.GetObjectValue(Missing.Value), RuntimeHelpers.GetObjectValue(Missing.Value));
