@@ -1,7 +1,8 @@
 // Stands in for the Windows Task Scheduler 2.0 COM API (taskschd) for this program's tests and
 // tries, on machines where that COM API is not available (under Mono, Marshal.GetTypeFromCLSID
 // throws PlatformNotSupportedException). It has only the members the program calls, with the
-// same names and Windows' numeric enum values. TaskSchedulerClass.cs keeps the tasks on disk.
+// same names and Windows' numeric enum values (the 0 ones are the defaults of unset fields).
+// TaskSchedulerClass.cs keeps the tasks on disk.
 using System.Collections;
 
 namespace TaskScheduler
@@ -9,7 +10,6 @@ namespace TaskScheduler
     public enum _TASK_ACTION_TYPE
     {
         TASK_ACTION_EXEC = 0,
-        TASK_ACTION_COM_HANDLER = 5,
         TASK_ACTION_SEND_EMAIL = 6,
         TASK_ACTION_SHOW_MESSAGE = 7
     }
@@ -17,39 +17,18 @@ namespace TaskScheduler
     public enum _TASK_COMPATIBILITY
     {
         TASK_COMPATIBILITY_AT = 0,
-        TASK_COMPATIBILITY_V1 = 1,
-        TASK_COMPATIBILITY_V2 = 2,
-        TASK_COMPATIBILITY_V2_1 = 3,
-        TASK_COMPATIBILITY_V2_2 = 4,
-        TASK_COMPATIBILITY_V2_3 = 5,
-        TASK_COMPATIBILITY_V2_4 = 6
+        TASK_COMPATIBILITY_V2 = 2
     }
 
     public enum _TASK_TRIGGER_TYPE2
     {
         TASK_TRIGGER_EVENT = 0,
-        TASK_TRIGGER_TIME = 1,
-        TASK_TRIGGER_DAILY = 2,
-        TASK_TRIGGER_WEEKLY = 3,
-        TASK_TRIGGER_MONTHLY = 4,
-        TASK_TRIGGER_MONTHLYDOW = 5,
-        TASK_TRIGGER_IDLE = 6,
-        TASK_TRIGGER_REGISTRATION = 7,
-        TASK_TRIGGER_BOOT = 8,
-        TASK_TRIGGER_LOGON = 9,
-        TASK_TRIGGER_SESSION_STATE_CHANGE = 11,
-        TASK_TRIGGER_CUSTOM_TRIGGER_01 = 12
+        TASK_TRIGGER_DAILY = 2
     }
 
     public enum _TASK_LOGON_TYPE
     {
-        TASK_LOGON_NONE = 0,
-        TASK_LOGON_PASSWORD = 1,
-        TASK_LOGON_S4U = 2,
-        TASK_LOGON_INTERACTIVE_TOKEN = 3,
-        TASK_LOGON_GROUP = 4,
-        TASK_LOGON_SERVICE_ACCOUNT = 5,
-        TASK_LOGON_INTERACTIVE_TOKEN_OR_PASSWORD = 6
+        TASK_LOGON_NONE = 0
     }
 
     public interface ITaskService
@@ -101,7 +80,6 @@ namespace TaskScheduler
     /// <summary>The indexer is 1-based, as in COM.</summary>
     public interface ITriggerCollection
     {
-        int Count { get; }
         ITrigger this[int index] { get; }
         ITrigger Create(_TASK_TRIGGER_TYPE2 type);
     }
@@ -117,7 +95,6 @@ namespace TaskScheduler
     /// <summary>The indexer is 1-based, as in COM.</summary>
     public interface IActionCollection
     {
-        int Count { get; }
         IAction this[int index] { get; }
         IAction Create(_TASK_ACTION_TYPE type);
     }
