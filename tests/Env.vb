@@ -1,0 +1,146 @@
+Imports System.Diagnostics
+Imports System.Reflection
+
+''' <summary>
+''' What the tests run in: the SQL Server and SMTP stand-ins started once, the registry values that
+''' point at them, the event log and the task store in a folder of their own, and helpers that start
+''' the window as the program does.
+''' </summary>
+Module Env
+	Public ReadOnly Root As String = Path.Combine(Path.GetTempPath, $"sqlbaklite-tests-{Process.GetCurrentProcess.Id}")
+	Public ReadOnly Repo As String = FindRepo(AppDomain.CurrentDomain.BaseDirectory)
+	Public ReadOnly ExePath As String = GetType(Dalrenix.SQLBakLite).Assembly.Location
+	Public ReadOnly CfgPath As String = Path.Combine(Path.GetDirectoryName(ExePath), "CFG.XML")
+	Public ReadOnly Data As String = Path.Combine(Root, "data")
+	Public ReadOnly Bak As String = Path.Combine(Root, "bak")
+	Public ReadOnly Copia As String = Path.Combine(Root, "copia")
+	Public ReadOnly EventDir As String = Path.Combine(Root, "eventlog")
+	Public ReadOnly MailDir As String = Path.Combine(Root, "mail", "new")
+	Public ReadOnly WinRAR As String = Path.Combine(Repo, "stubs", "winrar")
+	Public Server As String
+	Private _Sql, _Smtp As Process
+	Private _Started As Boolean
+
+	Private Function FindRepo(Dir As String) As String
+		Do Until Directory.Exists(Path.Combine(Dir, "stubs"))
+			Dir = Path.GetDirectoryName(Dir.TrimEnd("/"c))
+		Loop
+		Return Dir
+	End Function
+
+	''' <summary>
+	''' Starts a server that ends when its standard input closes, that is when this process ends.
+	''' </summary>
+	Private Function Start(Cmd As String) As Process
+		Return Process.Start(New ProcessStartInfo("bash", $"-c '/usr/bin/python3 {Cmd} & read; kill $!'") With {
+			                     .UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True})
+	End Function
+
+	''' <summary>
+	''' Writes the registry values as the product does, through stubs/registry.sh, into the given
+	''' store of Mono's registry.
+	''' </summary>
+	Public Sub WriteRegistry(Store As String, Db As String, Psw As String)
+		Dim P As New ProcessStartInfo("bash", $"""{Repo}/stubs/registry.sh"" ""{Server}"" ""{Db}"" sa ""{Psw}""") With {.UseShellExecute = False}
+		P.EnvironmentVariables("MONO_REGISTRY_PATH") = Store
+		Process.Start(P).WaitForExit()
+	End Sub
+
+	Public Sub Init()
+		If _Started Then Return
+		_Started = True
+		If Directory.Exists(Root) Then Directory.Delete(Root, True)
+		Directory.CreateDirectory(Data)
+		For Each Db As String In {"master", "model", "msdb", "Lattice", "Extra"}
+			Dim Bytes(30000) As Byte
+			Call New Random(Db.Length).NextBytes(Bytes)
+			File.WriteAllBytes(Path.Combine(Data, $"{Db}.mdf"), Bytes)
+		Next
+
+		_Sql = Start($"""{Repo}/stubs/sqlserver.py"" --port 0 --data ""{Data}"" --user sa --password secret")
+		Server = _Sql.StandardOutput.ReadLine.Replace("listening on ", "")
+		_Smtp = Start($"-m aiosmtpd -n -l localhost:465 -c aiosmtpd.handlers.Mailbox ""{Path.Combine(Root, "mail")}""")
+
+		Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(Root, "registry"))
+		Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", $"local:{EventDir}")
+		Environment.SetEnvironmentVariable("TASKSCHEDULER_DIR", Path.Combine(Root, "tasks"))
+		WriteRegistry(Path.Combine(Root, "registry"), "Lattice", "secret")
+	End Sub
+
+	''' <summary>
+	''' Empties the backup and copy folders and writes CFG.XML (none for Nothing).
+	''' </summary>
+	Public Sub Prepare(Cfg As Dalrenix.Cfg)
+		Init()
+		For Each Dir As String In {Bak, Copia}
+			If Directory.Exists(Dir) Then Directory.Delete(Dir, True)
+			Directory.CreateDirectory(Dir)
+		Next
+		File.Delete(CfgPath)
+		Cfg?.Sz(CfgPath)
+	End Sub
+
+	''' <summary>
+	''' Opens the window as the program does, with the given settings unless Keep.
+	''' </summary>
+	Public Function NewForm(Optional Cfg As Dalrenix.Cfg = Nothing, Optional Keep As Boolean = False) As Dalrenix.SQLBakLite
+		If Keep Then Init() Else Prepare(Cfg)
+		Dim Frm As New Dalrenix.SQLBakLite
+		Frm.Show()
+		Return Frm
+	End Function
+
+	''' <summary>
+	''' The settings of a backup to Bak, copied to Copia.
+	''' </summary>
+	Public Function BakCfg(Fmt As Dalrenix.SQLBakLite.FmtComp) As Dalrenix.Cfg
+		Return New Dalrenix.Cfg With {.NomArchBak = Path.Combine(Bak, "{0}.bak"), .FmtComp = Fmt, .EsComp = True,
+		                              .EsCopA = True, .FldrCopA = Copia, .MailSMTP = "localhost", .RutWinRAR = WinRAR}
+	End Function
+
+	''' <summary>
+	''' Runs Click and hands each dialog that it opens to Act (by default: close it); returns them.
+	''' </summary>
+	Public Function Dialogs(Click As System.Action, Optional Act As System.Action(Of Form) = Nothing) As List(Of Form)
+		Dim Seen As New List(Of Form)
+		Dim T As New Timer With {.Interval = 100}
+		AddHandler T.Tick, Sub()
+			                   For Each Dlg As Form In Application.OpenForms.Cast(Of Form).Where(Function(F) F.Modal And Not Seen.Contains(F)).ToList
+				                   Seen.Add(Dlg)
+				                   If Act Is Nothing Then Dlg.Close() Else Act(Dlg)
+			                   Next
+		                   End Sub
+		T.Start()
+		Click()
+		T.Stop()
+		Return Seen
+	End Function
+
+	''' <summary>
+	''' The text of a message box.
+	''' </summary>
+	Public Function MsgText(Dlg As Form) As String
+		Return Dlg.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Dlg)
+	End Function
+
+	''' <summary>
+	''' Runs SQLBakLite.exe -B with the given registry store and waits for it to end.
+	''' </summary>
+	Public Function RunBatch(Cfg As Dalrenix.Cfg, Optional Store As String = Nothing) As Integer
+		Prepare(Cfg)
+		Dim P As New ProcessStartInfo("mono", $"""{ExePath}"" -B") With {.UseShellExecute = False}
+		If Store IsNot Nothing Then P.EnvironmentVariables("MONO_REGISTRY_PATH") = Store
+		Using Run As Process = Process.Start(P)
+			Assert.True(Run.WaitForExit(120000), "-B did not end")
+			Return Run.ExitCode
+		End Using
+	End Function
+
+	''' <summary>
+	''' The texts of the event log entries written so far.
+	''' </summary>
+	Public Function EventTexts() As String
+		If Not Directory.Exists(EventDir) Then Return ""
+		Return String.Join(vbLf, Directory.GetFiles(EventDir, "*.log", SearchOption.AllDirectories).Select(AddressOf File.ReadAllText))
+	End Function
+End Module
