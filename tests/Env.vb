@@ -124,23 +124,41 @@ Module Env
 	End Function
 
 	''' <summary>
-	''' Runs SQLBakLite.exe -B with the given registry store and waits for it to end.
+	''' Runs SQLBakLite.exe -B, with the given registry store, to its end; returns its event log.
 	''' </summary>
-	Public Function RunBatch(Cfg As Dalrenix.Cfg, Optional Store As String = Nothing) As Integer
+	Public Function RunBatch(Cfg As Dalrenix.Cfg, Optional Store As String = Nothing) As String
 		Prepare(Cfg)
+		Dim Log As String = Path.Combine(Root, $"eventlog-{Guid.NewGuid}")
 		Dim P As New ProcessStartInfo("mono", $"""{ExePath}"" -B") With {.UseShellExecute = False}
+		P.EnvironmentVariables("MONO_EVENTLOG_TYPE") = $"local:{Log}"
 		If Store IsNot Nothing Then P.EnvironmentVariables("MONO_REGISTRY_PATH") = Store
 		Using Run As Process = Process.Start(P)
 			Assert.True(Run.WaitForExit(120000), "-B did not end")
-			Return Run.ExitCode
+			Assert.Equal(0, Run.ExitCode)
 		End Using
+		Return EventTexts(Log)
 	End Function
 
 	''' <summary>
-	''' The texts of the event log entries written so far.
+	''' The texts of the event log entries kept in Dir.
 	''' </summary>
-	Public Function EventTexts() As String
-		If Not Directory.Exists(EventDir) Then Return ""
-		Return String.Join(vbLf, Directory.GetFiles(EventDir, "*.log", SearchOption.AllDirectories).Select(AddressOf File.ReadAllText))
+	Public Function EventTexts(Optional Dir As String = Nothing) As String
+		Dir = If(Dir, EventDir)
+		If Not Directory.Exists(Dir) Then Return ""
+		Return String.Join(vbLf, Directory.GetFiles(Dir, "*.log", SearchOption.AllDirectories).OrderBy(Function(F) Val(Path.GetFileName(F))).Select(AddressOf File.ReadAllText))
+	End Function
+
+	''' <summary>
+	''' The names of the files in Dir, in order.
+	''' </summary>
+	Public Function Names(Dir As String) As String()
+		Return Directory.GetFiles(Dir).Select(AddressOf Path.GetFileName).OrderBy(Function(N) N, StringComparer.Ordinal).ToArray
+	End Function
+
+	''' <summary>
+	''' What the database Db holds.
+	''' </summary>
+	Public Function DbBytes(Db As String) As Byte()
+		Return File.ReadAllBytes(Path.Combine(Data, $"{Db}.mdf"))
 	End Function
 End Module

@@ -770,7 +770,7 @@ Public Class SQLBakLite
 		
 	End Sub
 	
-	Private Sub ExeBak_Click(sender As System.Object, e As System.EventArgs) Handles toolBak.Click
+	Private Sub ExeBak_Click(sender As System.Object, e As System.EventArgs) Handles toolBak.Click, mnuExeBak.Click
 		' Same order as batch mode: system and extra databases first, then the main one.
 		If _EsIclDbAdc Then
 			Exe_BakDbAdc

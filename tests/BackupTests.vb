@@ -1,0 +1,114 @@
+Imports Dalrenix
+Imports SharpCompress.Archives
+
+''' <summary>
+''' Backups through the SQL Server stand-in, from the window and unattended.
+''' </summary>
+Public Class BackupTests
+
+	''' <summary>
+	''' The one file kept in a Zip.
+	''' </summary>
+	Private Function Unzip(Arch As String) As Byte()
+		Using Zip As IArchive = ArchiveFactory.Open(Arch), Ms As New MemoryStream
+			Zip.Entries.Single.WriteTo(Ms)
+			Return Ms.ToArray
+		End Using
+	End Function
+
+	<Fact>
+	Public Sub ZipBackupIsCopiedWithTheDateAndTheBakDeleted()
+		Dim C As Cfg = BakCfg(SQLBakLite.FmtComp.Zip)
+		C.EsAnxFchNom = True : C.EsBrrBak = True
+		Dim Frm As SQLBakLite = NewForm(C)
+
+		Frm.toolBak.PerformClick()
+		Frm.Close()
+
+		Assert.Equal({"Lattice.zip"}, Names(Bak))
+		Assert.Equal(DbBytes("Lattice"), Unzip(Path.Combine(Bak, "Lattice.zip")))
+		Dim Cop As String = Assert.Single(Names(Copia))
+		Assert.Matches($"^Lattice\.{Now:yyyyMMdd}-\d{{4}}\.zip$", Cop)
+		Assert.Equal(DbBytes("Lattice"), Unzip(Path.Combine(Copia, Cop)))
+	End Sub
+
+	<Fact>
+	Public Sub MenuBacksUpInSqlFormatAndCopiesTheBakItself()
+		Dim Frm As SQLBakLite = NewForm(BakCfg(SQLBakLite.FmtComp.SQL))
+
+		Frm.mnuExeBak.PerformClick()
+		Frm.Close()
+
+		Assert.Equal({"Lattice.bak"}, Names(Bak))
+		Assert.Equal(DbBytes("Lattice"), File.ReadAllBytes(Path.Combine(Copia, "Lattice.bak")))
+	End Sub
+
+	<Fact>
+	Public Sub RetentionDeletesOnlyCopiesOlderThanTheDays()
+		Dim C As Cfg = BakCfg(SQLBakLite.FmtComp.Zip)
+		C.EsBrrDsBak = True : C.DsBak = 3
+		Dim Frm As SQLBakLite = NewForm(C)
+		For Each Ds As Integer In {4, 2}
+			Dim Old As String = Path.Combine(Copia, $"Lattice.{Ds}.zip")
+			File.WriteAllText(Old, "")
+			File.SetLastWriteTime(Old, Now.AddDays(-Ds))
+		Next
+
+		Frm.toolBak.PerformClick()
+		Frm.Close()
+
+		Assert.Equal({"Lattice.2.zip", "Lattice.zip"}, Names(Copia))
+	End Sub
+
+	<Fact>
+	Public Sub ExtraDatabasesGoFirstBesideTheMainOneAndAMissingOneIsReported()
+		Dim C As Cfg = BakCfg(SQLBakLite.FmtComp.Zip)
+		C.EsIclDbAdc = True : C.LstDbAdc = " Extra ,Nope"
+		Dim Frm As SQLBakLite = NewForm(C)
+
+		Dim Msg As Form = Dialogs(AddressOf Frm.toolBak.PerformClick).Single
+		Frm.Close()
+
+		Assert.Contains("Cannot open database ""Nope""", MsgText(Msg))
+		Dim Zips As String() = {"Extra.zip", "Lattice.zip", "master.zip", "model.zip", "msdb.zip"}
+		Assert.Equal(Zips, Names(Copia))
+		Assert.Equal(Zips.Concat({"Extra.bak", "Lattice.bak", "master.bak", "model.bak", "msdb.bak"}).OrderBy(Function(N) N, StringComparer.Ordinal), Names(Bak))
+		Assert.Equal(DbBytes("msdb"), Unzip(Path.Combine(Bak, "msdb.zip")))
+		Assert.True(File.GetLastWriteTime(Path.Combine(Bak, "Extra.zip")) <= File.GetLastWriteTime(Path.Combine(Bak, "Lattice.bak")))
+	End Sub
+
+	<Fact>
+	Public Sub ConnectionTestSaysOk()
+		Dim Frm As SQLBakLite = NewForm()
+
+		Frm.toolCnxTst.PerformClick()
+
+		Assert.Equal("Conexión OK", Frm.lblStMsg.Text)
+		Frm.Close()
+	End Sub
+
+	<Fact>
+	Public Sub UnattendedRunBacksUpEverythingAndEnds()
+		Dim C As Cfg = BakCfg(SQLBakLite.FmtComp.Zip)
+		C.EsIclDbAdc = True : C.EsBrrBak = True
+
+		Dim Log As String = RunBatch(C)
+
+		Assert.Equal({"Lattice.zip", "master.zip", "model.zip", "msdb.zip"}, Names(Bak))
+		Assert.Equal(Names(Bak), Names(Copia))
+		Assert.Contains("Iniciando respaldo de Lattice", Log)
+		Assert.True(Log.IndexOf("Iniciando respaldo de msdb") < Log.IndexOf("Iniciando respaldo de Lattice"))
+	End Sub
+
+	<Fact>
+	Public Sub UnattendedRunWithAWrongPasswordLogsTheLoginError()
+		Dim Store As String = Path.Combine(Root, "registry-wrong")
+		WriteRegistry(Store, "Lattice", "mala")
+
+		Dim Log As String = RunBatch(BakCfg(SQLBakLite.FmtComp.Zip), Store)
+
+		Assert.Contains("Login failed for user 'sa'.", Log)
+		Assert.Empty(Names(Bak))
+		Assert.Empty(Names(Copia))
+	End Sub
+End Class
