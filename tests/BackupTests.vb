@@ -101,14 +101,20 @@ Public Class BackupTests
 	End Sub
 
 	<Fact>
-	Public Sub UnattendedRunWithAWrongPasswordLogsTheLoginError()
+	Public Sub UnattendedRunWithAWrongPasswordLogsAndReportsTheLoginError()
 		Dim Store As String = Path.Combine(Root, "registry-wrong")
 		WriteRegistry(Store, "Lattice", "mala")
+		Dim C As Cfg = BakCfg(SQLBakLite.FmtComp.Zip)
+		C.EsNtfMail = True : C.NtfA = "avisos@correo.example"
 
-		Dim Log As String = RunBatch(BakCfg(SQLBakLite.FmtComp.Zip), Store)
+		Dim Log As String = RunBatch(C, Store)
 
 		Assert.Contains("Login failed for user 'sa'.", Log)
 		Assert.Empty(Names(Bak))
 		Assert.Empty(Names(Copia))
+		Dim Mail As String = Mails.Single
+		Assert.Contains("<TD>Lattice</TD>", Mail)
+		Assert.Contains("<font color=3D'Red'>Error</font>", Mail)
+		Assert.Contains("Error Respaldo: Login failed for user 'sa'.", Mail)
 	End Sub
 End Class

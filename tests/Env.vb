@@ -68,7 +68,7 @@ Module Env
 	End Sub
 
 	''' <summary>
-	''' Empties the backup and copy folders and writes CFG.XML (none for Nothing).
+	''' Empties the backup, copy and mail folders and writes CFG.XML (none for Nothing).
 	''' </summary>
 	Public Sub Prepare(Cfg As Dalrenix.Cfg)
 		Init()
@@ -76,6 +76,7 @@ Module Env
 			If Directory.Exists(Dir) Then Directory.Delete(Dir, True)
 			Directory.CreateDirectory(Dir)
 		Next
+		If Directory.Exists(MailDir) Then Array.ForEach(Directory.GetFiles(MailDir), AddressOf File.Delete)
 		File.Delete(CfgPath)
 		Cfg?.Sz(CfgPath)
 	End Sub
@@ -153,6 +154,13 @@ Module Env
 	''' </summary>
 	Public Function Names(Dir As String) As String()
 		Return Directory.GetFiles(Dir).Select(AddressOf Path.GetFileName).OrderBy(Function(N) N, StringComparer.Ordinal).ToArray
+	End Function
+
+	''' <summary>
+	''' The mails received since Prepare, their quoted-printable lines joined.
+	''' </summary>
+	Public Function Mails() As String()
+		Return Directory.GetFiles(MailDir).Select(Function(F) File.ReadAllText(F).Replace("=" & vbLf, "").Replace("=" & vbCrLf, "")).ToArray
 	End Function
 
 	''' <summary>
