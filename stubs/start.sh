@@ -9,7 +9,7 @@ here=$(cd "$(dirname "$0")/.." && pwd)
 run=${SQLBAKLITE_HOME:-$HOME/.sqlbaklite}
 bin=$here/001_Dalrenix/src/bin/Debug/net48
 dotnet build -nologo -v q "$here/001_Dalrenix/src" >/dev/null
-mkdir -p "$run/data" "$run/mail"
+mkdir -p "$run/data"
 for db in master model msdb Lattice; do
   [ -f "$run/data/$db.mdf" ] || head -c 200000 /dev/urandom > "$run/data/$db.mdf"
 done
