@@ -60,6 +60,14 @@ Module Env
 		_Sql = Start($"""{Repo}/stubs/sqlserver.py"" --port 0 --data ""{Data}"" --user sa --password secret")
 		Server = _Sql.StandardOutput.ReadLine.Replace("listening on ", "")
 		_Smtp = Start($"-m aiosmtpd -n -l localhost:465 -c aiosmtpd.handlers.Mailbox ""{Path.Combine(Root, "mail")}""")
+		For Wait As Integer = 1 To 100
+			Try
+				Using New Net.Sockets.TcpClient("localhost", 465) : End Using
+				Exit For
+			Catch ex As Net.Sockets.SocketException
+				Threading.Thread.Sleep(100)
+			End Try
+		Next
 
 		Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(Root, "registry"))
 		Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", $"local:{EventDir}")
