@@ -78,13 +78,23 @@ Public Class BackupTests
 	End Sub
 
 	<Fact>
-	Public Sub ConnectionTestSaysOk()
+	Public Sub ConnectionTestSaysOkOrGivesTheLoginError()
 		Dim Frm As SQLBakLite = NewForm()
-
 		Frm.toolCnxTst.PerformClick()
-
 		Assert.Equal("Conexión OK", Frm.lblStMsg.Text)
 		Frm.Close()
+
+		Dim Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(SQLBakLite.wpyReg_SectionKey, True)
+		Dim Psw As Object = Key.GetValue("PswBd")
+		Key.SetValue("PswBd", Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("mala")))
+		Try
+			Dim Msg As Form = Dialogs(Sub() Frm = NewForm()).Single
+			Assert.Equal($"Error probando la conexión con {Server}.", MsgText(Msg))
+			Assert.Contains("Login failed for user 'sa'.", Assert.ThrowsAny(Of Exception)(AddressOf Frm.toolCnxTst.PerformClick).Message)
+			Frm.Close()
+		Finally
+			Key.SetValue("PswBd", Psw)
+		End Try
 	End Sub
 
 	<Fact>
