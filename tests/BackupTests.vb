@@ -1,20 +1,9 @@
 Imports Dalrenix
-Imports SharpCompress.Archives
 
 ''' <summary>
 ''' Backups through the SQL Server stand-in, from the window and unattended.
 ''' </summary>
 Public Class BackupTests
-
-	''' <summary>
-	''' The one file kept in a Zip.
-	''' </summary>
-	Private Function Unzip(Arch As String) As Byte()
-		Using Zip As IArchive = ArchiveFactory.Open(Arch), Ms As New MemoryStream
-			Zip.Entries.Single.WriteTo(Ms)
-			Return Ms.ToArray
-		End Using
-	End Function
 
 	<Fact>
 	Public Sub ZipBackupIsCopiedWithTheDateAndTheBakDeleted()
@@ -26,10 +15,10 @@ Public Class BackupTests
 		Frm.Close()
 
 		Assert.Equal({"Lattice.zip"}, Names(Bak))
-		Assert.Equal(DbBytes("Lattice"), Unzip(Path.Combine(Bak, "Lattice.zip")))
+		Assert.Equal(DbBytes("Lattice"), Unpack(Path.Combine(Bak, "Lattice.zip")))
 		Dim Cop As String = Assert.Single(Names(Copia))
 		Assert.Matches($"^Lattice\.{Now:yyyyMMdd}-\d{{4}}\.zip$", Cop)
-		Assert.Equal(DbBytes("Lattice"), Unzip(Path.Combine(Copia, Cop)))
+		Assert.Equal(DbBytes("Lattice"), Unpack(Path.Combine(Copia, Cop)))
 	End Sub
 
 	<Fact>
@@ -73,7 +62,7 @@ Public Class BackupTests
 		Dim Zips As String() = {"Extra.zip", "Lattice.zip", "master.zip", "model.zip", "msdb.zip"}
 		Assert.Equal(Zips, Names(Copia))
 		Assert.Equal(Zips.Concat({"Extra.bak", "Lattice.bak", "master.bak", "model.bak", "msdb.bak"}).OrderBy(Function(N) N, StringComparer.Ordinal), Names(Bak))
-		Assert.Equal(DbBytes("msdb"), Unzip(Path.Combine(Bak, "msdb.zip")))
+		Assert.Equal(DbBytes("msdb"), Unpack(Path.Combine(Bak, "msdb.zip")))
 		Assert.True(File.GetLastWriteTime(Path.Combine(Bak, "Extra.zip")) <= File.GetLastWriteTime(Path.Combine(Bak, "Lattice.bak")))
 	End Sub
 

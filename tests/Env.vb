@@ -1,5 +1,6 @@
 Imports System.Diagnostics
 Imports System.Reflection
+Imports SharpCompress.Archives
 
 ''' <summary>
 ''' What the tests run in: the SQL Server and SMTP stand-ins started once, the registry values that
@@ -169,6 +170,16 @@ Module Env
 	''' </summary>
 	Public Function Mails() As String()
 		Return Directory.GetFiles(MailDir).Select(Function(F) File.ReadAllText(F).Replace("=" & vbLf, "").Replace("=" & vbCrLf, "")).ToArray
+	End Function
+
+	''' <summary>
+	''' The one file kept in an archive, or in a set of RAR volumes.
+	''' </summary>
+	Public Function Unpack(ParamArray Vols As String()) As Byte()
+		Using Arch As IArchive = ArchiveFactory.Open(Vols.Select(Function(V) New FileInfo(V))), Ms As New MemoryStream
+			Arch.Entries.Single.WriteTo(Ms)
+			Return Ms.ToArray
+		End Using
 	End Function
 
 	''' <summary>

@@ -1,21 +1,9 @@
 Imports Dalrenix
-Imports SharpCompress.Archives
-Imports SharpCompress.Archives.Rar
 
 ''' <summary>
 ''' RAR compression through the WinRAR stand-in, and the notification mail.
 ''' </summary>
 Public Class RarMailTests
-
-	''' <summary>
-	''' The one file kept in a RAR archive or a set of volumes.
-	''' </summary>
-	Private Function Unrar(ParamArray Vols As String()) As Byte()
-		Using Rar As RarArchive = RarArchive.Open(Vols.Select(Function(V) New FileInfo(V))), Ms As New MemoryStream
-			Rar.Entries.Single.WriteTo(Ms)
-			Return Ms.ToArray
-		End Using
-	End Function
 
 	<Fact>
 	Public Sub RarBackupIsCopiedAndTheBakDeleted()
@@ -28,7 +16,7 @@ Public Class RarMailTests
 
 		Assert.Equal({"Lattice.rar"}, Names(Bak))
 		Assert.Equal({"Lattice.rar"}, Names(Copia))
-		Assert.Equal(DbBytes("Lattice"), Unrar(Path.Combine(Copia, "Lattice.rar")))
+		Assert.Equal(DbBytes("Lattice"), Unpack(Path.Combine(Copia, "Lattice.rar")))
 	End Sub
 
 	<Fact>
@@ -42,7 +30,7 @@ Public Class RarMailTests
 
 		Dim Vols As String() = {"Lattice.part1.rar", "Lattice.part2.rar", "Lattice.part3.rar"}
 		Assert.Equal(Vols, Names(Copia))
-		Assert.Equal(DbBytes("Lattice"), Unrar(Vols.Select(Function(V) Path.Combine(Copia, V)).ToArray))
+		Assert.Equal(DbBytes("Lattice"), Unpack(Vols.Select(Function(V) Path.Combine(Copia, V)).ToArray))
 	End Sub
 
 	<Fact>
