@@ -60,15 +60,12 @@ Module Env
 
 		_Sql = Start($"""{Repo}/stubs/sqlserver.py"" --port 0 --data ""{Data}"" --user sa --password secret")
 		Server = _Sql.StandardOutput.ReadLine.Replace("listening on ", "")
-		_Smtp = Start($"-m aiosmtpd -n -l localhost:465 -c aiosmtpd.handlers.Mailbox ""{Path.Combine(Root, "mail")}""")
-		For Wait As Integer = 1 To 100
-			Try
-				Using New Net.Sockets.TcpClient("localhost", 465) : End Using
-				Exit For
-			Catch ex As Net.Sockets.SocketException
-				Threading.Thread.Sleep(100)
-			End Try
-		Next
+		Dim Cert As String = Path.Combine(Root, "smtp.crt")
+		_Smtp = Start($"""{Repo}/stubs/smtpserver.py"" --port 587 --mail ""{Path.Combine(Root, "mail")}"" --cert ""{Cert}"" --user avisos --password secret")
+		_Smtp.StandardOutput.ReadLine()
+		' The mail server's certificate is trusted through a Mono store of the tests' own.
+		Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Root, "config"))
+		Process.Start(New ProcessStartInfo("cert-sync", $"--user ""{Cert}""") With {.UseShellExecute = False, .RedirectStandardOutput = True}).WaitForExit()
 
 		Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(Root, "registry"))
 		Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", $"local:{EventDir}")
@@ -105,7 +102,8 @@ Module Env
 	''' </summary>
 	Public Function BakCfg(Fmt As Dalrenix.SQLBakLite.FmtComp) As Dalrenix.Cfg
 		Return New Dalrenix.Cfg With {.NomArchBak = Path.Combine(Bak, "{0}.bak"), .FmtComp = Fmt, .EsComp = True,
-		                              .EsCopA = True, .FldrCopA = Copia, .MailSMTP = "localhost", .RutWinRAR = WinRAR}
+		                              .EsCopA = True, .FldrCopA = Copia, .MailSMTP = "localhost", .MailUsr = "avisos",
+		                              .MailPsw = "secret", .RutWinRAR = WinRAR}
 	End Function
 
 	''' <summary>

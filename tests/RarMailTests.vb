@@ -49,16 +49,27 @@ Public Class RarMailTests
 
 	<Fact>
 	Public Sub TestMailReachesEveryAddress()
-		Dim C As New Cfg With {.EsNtfMail = True, .NtfA = "uno@correo.example, dos@correo.example", .MailSMTP = "localhost"}
+		Dim C As New Cfg With {.EsNtfMail = True, .NtfA = "uno@correo.example, dos@correo.example", .MailSMTP = "localhost",
+		                       .MailUsr = "avisos", .MailPsw = "secret"}
 		Dim Frm As SQLBakLite = NewForm(C)
 
-		Frm.cmdTstNtf.PerformClick()
+		Assert.Empty(Dialogs(AddressOf Frm.cmdTstNtf.PerformClick))
 		Frm.Close()
 
 		Assert.Equal("Correo de prueba enviado", Frm.lblStMsg.Text)
 		Dim Mail As String = Mails.Single
 		Assert.Contains("X-RcptTo: uno@correo.example, dos@correo.example", Mail)
 		Assert.Contains($"Correo de Prueba desde {Server}", Mail)
+
+		' A mail the server refuses, here for a wrong password, is shown as an error.
+		C.MailPsw = "mala"
+		Frm = NewForm(C)
+		Dim Msg As Form = Dialogs(AddressOf Frm.cmdTstNtf.PerformClick).Single
+		Frm.Close()
+
+		Assert.Contains("5.7.8 Authentication credentials invalid", MsgText(Msg))
+		Assert.NotEqual("Correo de prueba enviado", Frm.lblStMsg.Text)
+		Assert.Empty(Mails)
 	End Sub
 
 	<Fact>

@@ -1258,7 +1258,9 @@ Public Class SQLBakLite
 		Dim Pass As String = MailPsw
 
 		Try
-			Smtp.Port = 465
+			' Submission port with STARTTLS: SmtpClient cannot speak implicit TLS (465).
+			Smtp.Port = 587
+			Smtp.EnableSsl = True
 			
 			Smtp.Credentials = New System.Net.NetworkCredential(User, Pass)
 
@@ -1266,8 +1268,8 @@ Public Class SQLBakLite
 
 		Catch ex As Net.Mail.SmtpException
 			
-			' Transient mailbox errors are retried once after 5 seconds; a second failure is not
-			' caught here and reaches the caller.
+			' Transient mailbox errors are retried once after 5 seconds; a second failure, like any
+			' other error, reaches the caller.
 			Select Case ex.StatusCode
 					'do things for Smtp returned status codes
 					Case Net.Mail.SmtpStatusCode.TransactionFailed, Net.Mail.SmtpStatusCode.MailboxUnavailable, Net.Mail.SmtpStatusCode.MailboxBusy
@@ -1277,6 +1279,7 @@ Public Class SQLBakLite
 						WriteToEventLog("Mensaje enviado")
 					Case Else
 						WriteToEventLog(ex.StatusCode.ToString, , EventLogEntryType.Error)
+						Throw
 				End Select
 			
 		Catch ex As Exception
@@ -1286,6 +1289,7 @@ Public Class SQLBakLite
 		Finally
 			' Disposing the message also releases its alternate views and attachments.
 			Msg.Dispose
+			Smtp.Dispose
 		End Try
 
 	End Sub
