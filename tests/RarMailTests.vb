@@ -45,6 +45,16 @@ Public Class RarMailTests
 		Assert.StartsWith("Error comprimiendo respaldo.", MsgText(Msg))
 		Assert.Equal({"Lattice.bak"}, Names(Bak))
 		Assert.Empty(Names(Copia))
+
+		' WinRAR ending with an error code, here for a switch it does not know, is one too.
+		C.RutWinRAR = WinRAR : C.PmtWinRAR = "a -ep -zz"
+		Frm = NewForm(C)
+		Dialogs(AddressOf Frm.toolBak.PerformClick)
+		Frm.Close()
+
+		Assert.Equal({"Lattice.bak"}, Names(Bak))
+		Assert.Empty(Names(Copia))
+		Assert.Contains("WinRAR terminó con el código 7", EventTexts)
 	End Sub
 
 	<Fact>

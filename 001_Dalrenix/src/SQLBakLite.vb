@@ -758,7 +758,6 @@ Public Class SQLBakLite
 				' A "-v" switch in the parameters makes RAR volumes, which need the pattern copy
 				' in CopBakMultA instead of a single-file copy.
 				EsVol = PmtWinRAR.Contains("-v")
-				EsOkComp = True
 				
 			Case FmtComp.Zip
 				ZipBak(NomArchBak, NomArchCompd, Ierr)
@@ -852,8 +851,11 @@ Public Class SQLBakLite
 			' "D:\Bak\Ventas.bak".
 			Comando = $"{Pmt} ""{NomArchRAR}"" ""{NomArch}"""
 			
-			' Blocks until the archiver exits so the .rar exists before the delete and copy steps.
-			Process.Start(New ProcessStartInfo(RutWinRAR, Comando) With{.UseShellExecute = True, .WorkingDirectory = Pth}).WaitForExit
+			' Blocks until the archiver exits so the .rar exists before the delete and copy steps;
+			' an exit code other than 0 is an error, as when WinRAR cannot run.
+			Dim PrcRAR As Process = Process.Start(New ProcessStartInfo(RutWinRAR, Comando) With{.UseShellExecute = True, .WorkingDirectory = Pth})
+			PrcRAR.WaitForExit
+			If PrcRAR.ExitCode <> 0 Then Throw New Exception($"WinRAR terminó con el código {PrcRAR.ExitCode}")
 
 			NomArchRARd = NomArchRAR
 			EsOk = True
