@@ -58,6 +58,18 @@ Public Class RarMailTests
 	End Sub
 
 	<Fact>
+	Public Sub UnattendedRunWithoutWinRAREndsAndReportsIt()
+		Dim C As Cfg = BakCfg(SQLBakLite.FmtComp.RAR)
+		C.RutWinRAR = Path.Combine(Root, "WinRAR", "WinRAR.exe") : C.EsNtfMail = True : C.NtfA = "avisos@correo.example"
+
+		Dim Log As String = RunBatch(C)
+
+		Assert.Contains("Error comprimiendo respaldo.", Log)
+		Assert.Equal({"Lattice.bak"}, Names(Bak))
+		Assert.Matches("<TD>Lattice</TD><TD>[^<]+</TD><TD><font color=3D'Green'>Ok</font></TD><TD><font color=3D'Red'>Error</font></TD>", Mails.Single)
+	End Sub
+
+	<Fact>
 	Public Sub TestMailReachesEveryAddress()
 		Dim C As New Cfg With {.EsNtfMail = True, .NtfA = "uno@correo.example, dos@correo.example", .MailSMTP = "localhost",
 		                       .MailUsr = "avisos", .MailPsw = "secret"}

@@ -559,19 +559,6 @@ Public Class SQLBakLite
 				Arch_BrrAnt(_FldrCopA, _DsBak, IErrDsBrr)
 			End If
 			
-			' Only the main database is reported; Exe_BakDbAdc sends no notification.
-			DcsStBak.Add(_NomDB, New StBak(Now, EsBakOk, EsCompBak, EsCopAOk, IErr, IErrCopA))
-
-			If _EsNtfMail Then 
-				SendNtfEmail(DcsStBak)
-			End If
-			
-			' End stops the process at once: the Finally below does not run, FormClosed never
-			' fires and Cfg_Grd never saves settings in batch mode.
-			If _EsBatch Then
-				End
-			End If
-			
 		Catch ex As Exception
 			
 			_Logger.Error(ex)
@@ -598,6 +585,19 @@ Public Class SQLBakLite
 			St_Set("Listo respaldo de '{3}' en {0:00}:{1:00}:{2:00}", TsTmpFin.Hours, TsTmpFin.Minutes, TsTmpFin.Seconds, NomArchBak)
 			
 		End Try
+		
+		' Only the main database is reported, after an error too; Exe_BakDbAdc sends no notification.
+		DcsStBak.Add(_NomDB, New StBak(Now, EsBakOk, EsCompBak, EsCopAOk, IErr, IErrCopA))
+
+		If _EsNtfMail Then 
+			SendNtfEmail(DcsStBak)
+		End If
+		
+		' End stops the process at once, after an error too: FormClosed never fires and Cfg_Grd
+		' never saves settings in batch mode.
+		If _EsBatch Then
+			End
+		End If
 	End Sub
 	
 	Private Sub Exe_BakDbAdc
