@@ -89,12 +89,12 @@ Public Class BackupTests
 	<Fact>
 	Public Sub UnattendedRunBacksUpEverythingAndEnds()
 		Dim C As Cfg = BakCfg(SQLBakLite.FmtComp.Zip)
-		C.EsIclDbAdc = True : C.EsBrrBak = True
+		C.EsIclDbAdc = True : C.EsBrrBak = True : C.EsAnxFchNom = True
 
-		Dim Log As String = RunBatch(C)
+		Dim Log As String = RunBatch(C, , "2026-12-16 15:30:00")
 
 		Assert.Equal({"Lattice.zip", "master.zip", "model.zip", "msdb.zip"}, Names(Bak))
-		Assert.Equal(Names(Bak), Names(Copia))
+		Assert.Equal(Names(Bak).Select(Function(N) N.Replace(".zip", ".20261216-1530.zip")), Names(Copia))
 		Assert.Contains("Iniciando respaldo de Lattice", Log)
 		Assert.True(Log.IndexOf("Iniciando respaldo de msdb") < Log.IndexOf("Iniciando respaldo de Lattice"))
 	End Sub

@@ -132,12 +132,14 @@ Module Env
 	End Function
 
 	''' <summary>
-	''' Runs SQLBakLite.exe -B, with the given registry store, to its end; returns its event log.
+	''' Runs SQLBakLite.exe -B, with the given registry store and at the given clock time (faketime), to
+	''' its end; returns its event log.
 	''' </summary>
-	Public Function RunBatch(Cfg As Dalrenix.Cfg, Optional Store As String = Nothing) As String
+	Public Function RunBatch(Cfg As Dalrenix.Cfg, Optional Store As String = Nothing, Optional Clock As String = Nothing) As String
 		Prepare(Cfg)
 		Dim Log As String = Path.Combine(Root, $"eventlog-{Guid.NewGuid}")
 		Dim P As New ProcessStartInfo("mono", $"""{ExePath}"" -B") With {.UseShellExecute = False}
+		If Clock IsNot Nothing Then P.Arguments = $"""{Clock}"" mono {P.Arguments}" : P.FileName = "faketime"
 		P.EnvironmentVariables("MONO_EVENTLOG_TYPE") = $"local:{Log}"
 		If Store IsNot Nothing Then P.EnvironmentVariables("MONO_REGISTRY_PATH") = Store
 		Using Run As Process = Process.Start(P)

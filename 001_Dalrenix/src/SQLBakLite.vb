@@ -402,8 +402,8 @@ Public Class SQLBakLite
 				If PtoPos > 0 Then FchFmt = NomArchBk.Substring(0, PtoPos)
 				FchFmt = My.Computer.FileSystem.GetName(FchFmt)
 				
-				' With a date "Ventas.zip" becomes "Ventas.<yyyyMMdd-hhmm>.zip".
-				FchFmt = String.Format("{0}.{1:yyyyMMdd-hhmm}", FchFmt, Now)
+				' With a date "Ventas.zip" becomes "Ventas.<yyyyMMdd-HHmm>.zip".
+				FchFmt = String.Format("{0}.{1:yyyyMMdd-HHmm}", FchFmt, Now)
 			End If
 			
 			NomArchDst = Path.Combine(PthDst, $"{FchFmt}{Pf}")
