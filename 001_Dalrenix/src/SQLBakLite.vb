@@ -104,6 +104,8 @@ Public Class SQLBakLite
 
 		Catch Ex As Exception
 			Return False
+		Finally
+			objEventLog.Dispose
 		End Try
 	End Function
 	
@@ -119,9 +121,11 @@ Public Class SQLBakLite
 			_Logger.Info(String.Format("Archivo {0} Borrado", NomArch))
 			
 		Catch ex As IOException
-			' An IOException (e.g. file in use) is not rethrown: after a 5 second pause the method
-			' returns and the file may still exist.
+			' An IOException (e.g. file in use) is logged and rethrown after a 5 second pause, so
+			' the caller knows the file is still there.
 			Threading.Thread.Sleep(5000)
+			_Logger.Error(ex)
+			Throw
 		
 		Catch ex As Exception
 			_Logger.Error(ex)
@@ -496,7 +500,7 @@ Public Class SQLBakLite
 		If Not Cnx.State = ConnectionState.Open Then
 			Cnx.Open
 			
-			Dim Res As Object = New SqlCommand ("select serverproperty('standard')", Cnx).ExecuteScalar
+			Dim Res As Object = New SqlCommand ("select serverproperty('edition')", Cnx).ExecuteScalar
 			Dim VerSrv As String = IIf(IsDbNull(Res) , "" , Res.ToString)
 			
 			Cnx.Close
