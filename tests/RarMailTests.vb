@@ -71,8 +71,8 @@ Public Class RarMailTests
 
 	<Fact>
 	Public Sub TestMailReachesEveryAddress()
-		Dim C As New Cfg With {.EsNtfMail = True, .NtfA = "uno@correo.example, dos@correo.example", .MailSMTP = "localhost",
-		                       .MailUsr = "avisos", .MailPsw = "secret"}
+		Dim C As Cfg = BakCfg(SQLBakLite.FmtComp.Zip)
+		C.EsNtfMail = True : C.NtfA = "uno@correo.example, dos@correo.example"
 		Dim Frm As SQLBakLite = NewForm(C)
 
 		Assert.Empty(Dialogs(AddressOf Frm.cmdTstNtf.PerformClick))
