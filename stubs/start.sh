@@ -8,8 +8,8 @@
 set -eu
 here=$(cd "$(dirname "$0")/.." && pwd)
 run=${SQLBAKLITE_HOME:-$HOME/.sqlbaklite}
-bin=$here/001_Dalrenix/src/bin/Debug/net48
-dotnet build -nologo -v q "$here/001_Dalrenix/src" >/dev/null
+bin=$here/src/Dalrenix/bin/Debug/net48
+dotnet build -nologo -v q "$here/src/Dalrenix" >/dev/null
 mkdir -p "$run/data"
 for db in master model msdb Lattice; do
   [ -f "$run/data/$db.mdf" ] || head -c 200000 /dev/urandom > "$run/data/$db.mdf"
