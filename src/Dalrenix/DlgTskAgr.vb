@@ -15,11 +15,11 @@ Public Class DlgTskAgr
 		Dim CmdCnl As New Button With {.Text = "Cancelar", .DialogResult = DialogResult.Cancel}
 		Dim Y As Integer = 12
 
-		For Each off As KeyValuePair(Of String, Control) In New Dictionary(Of String, Control) From {
+		For Each Cmp As KeyValuePair(Of String, Control) In New Dictionary(Of String, Control) From {
 			{"Nombre:", txtNomTsk}, {"Descripción:", txtDscTsk}, {"Usuario:", txtUsr}, {"Contraseña:", txtPsw}, {"Inicio:", dtpIni}}
-			Controls.Add(New Label With {.Text = off.Key, .Location = New Drawing.Point(12, Y + 3), .AutoSize = True})
-			off.Value.SetBounds(100, Y, 260, 20)
-			Controls.Add(off.Value)
+			Controls.Add(New Label With {.Text = Cmp.Key, .Location = New Drawing.Point(12, Y + 3), .AutoSize = True})
+			Cmp.Value.SetBounds(100, Y, 260, 20)
+			Controls.Add(Cmp.Value)
 			Y += 26
 		Next
 

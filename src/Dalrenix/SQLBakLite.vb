@@ -136,14 +136,14 @@ Public Class SQLBakLite
 	Private Sub Arch_BrrAnt(Pth As String,Ds As Integer, ByRef Ierr As String)
 			
 		Try
-			For Each off As String In My.Computer.FileSystem.GetFiles(Pth, FileIO.SearchOption.SearchTopLevelOnly, "*.*")
+			For Each Arch As String In My.Computer.FileSystem.GetFiles(Pth, FileIO.SearchOption.SearchTopLevelOnly, "*.*")
 				
 				' Compares creation time with now minus Ds days; with Ds = 5 at noon, files
 				' created before noon five days earlier are deleted. Every top-level file in the
 				' folder is considered, not only backups.
-				If My.Computer.FileSystem.GetFileInfo(off).CreationTime < Now.AddDays(Ds * -1) Then
+				If My.Computer.FileSystem.GetFileInfo(Arch).CreationTime < Now.AddDays(Ds * -1) Then
 					Try
-						Arch_Brr(off)
+						Arch_Brr(Arch)
 					Catch ex As Exception
 						_Logger.Error(ex)
 						' The loop goes on with the remaining files; Ierr keeps only the last
@@ -339,12 +339,12 @@ Public Class SQLBakLite
 		Try
 			Dim Arr As String() = Directory.GetFiles(PthOri , WildCard)
 			
-			For Each off As String In Arr
-				Dim Nom As String = My.Computer.FileSystem.GetName(off)
+			For Each Arch As String In Arr
+				Dim Nom As String = My.Computer.FileSystem.GetName(Arch)
 				Dim NomDst As String = Path.Combine(PthDst, Nom)
 				SyncLock Me
-					File.Copy(off, NomDst, True)
-					St_Set("Copiando {0} a {1}...", off, NomDst)
+					File.Copy(Arch, NomDst, True)
+					St_Set("Copiando {0} a {1}...", Arch, NomDst)
 				End SyncLock
 			Next
 			
@@ -620,27 +620,27 @@ Public Class SQLBakLite
 		
 		If Not String.IsNullOrEmpty(txtLstDbAdc.Text) Then
 			Dim LstDbAdc As String() = txtLstDbAdc.Text.Split(",")
-			For Each off As String In LstDbAdc
-				DBLst.Add(off.Trim)
+			For Each NomDB As String In LstDbAdc
+				DBLst.Add(NomDB.Trim)
 			Next
 		End If
 		
 		Try
 			TsTmpIni = New TimeSpan(Now.Ticks)
 			
-			For Each off As String In DBLst
+			For Each NomDB As String In DBLst
 				
 				NomArchBak = String.Format(asNomArchBak.SelArch, _NomDB)
 				' Each extra database goes beside the main backup as "<name>.bak", e.g.
 				' "D:\Bak\master.bak".
-				NomArchBak = Path.Combine(Path.GetDirectoryName(NomArchBak), $"{off}.bak")
+				NomArchBak = Path.Combine(Path.GetDirectoryName(NomArchBak), $"{NomDB}.bak")
 				
 
 				' Errors are reset per database so one failure does not mark the following ones.
 				IErr = "" : IErrCopA = ""
 				EsBrrOk = False
 				
-				BakUpDBCmd (off, NomArchBak, EsBakOk, IErr)
+				BakUpDBCmd (NomDB, NomArchBak, EsBakOk, IErr)
 				
 				If String.IsNullOrEmpty(IErr) And EsBakOk Then 
 					Exe_CompDB(NomArchBak, NomArchCompd, EsCompBak, EsVolComp)
@@ -1233,20 +1233,20 @@ Public Class SQLBakLite
 			.From = New Net.Mail.MailAddress(From)
 
 			If Not String.IsNullOrEmpty(LstTo) Then
-				For Each off As String In LstTod
-					.To.Add(New Net.Mail.MailAddress(off))
+				For Each DirMail As String In LstTod
+					.To.Add(New Net.Mail.MailAddress(DirMail))
 				Next
 			End If
 
 			If Not String.IsNullOrEmpty(LstCC) Then
-				For Each off As String In LstCCd
-					.CC.Add(New Net.Mail.MailAddress(off))
+				For Each DirMail As String In LstCCd
+					.CC.Add(New Net.Mail.MailAddress(DirMail))
 				Next
 			End If
 
 			If Not String.IsNullOrEmpty(LstBCC) Then
-				For Each off As String In LstBCCd
-					.Bcc.Add(New Net.Mail.MailAddress(off))
+				For Each DirMail As String In LstBCCd
+					.Bcc.Add(New Net.Mail.MailAddress(DirMail))
 				Next
 			End If
 
@@ -1322,31 +1322,31 @@ Public Class SQLBakLite
             MsgWeb.AppendLine ("<TH>BD</TH><TH>Fecha</TH><TH>Respaldo</TH><TH>Zip</TH><TH>Copia</TH>")
             MsgWeb.AppendLine ("</TR>")
 			
-			For Each off As String In StDB.Keys
+			For Each NomDB As String In StDB.Keys
 			
-				MsgTxt.AppendLine($"{off}" & vbTab & $"{StDB(off).FchHrsExe:dd/MM/yyy hh:mm:ss}" & vbTab & IIf(StDB(off).St, "Ok", "Error") & vbTab & IIf(StDB(off).StZip, "Ok", "Error") & vbTab & IIf(StDB(off).StCopA, "Ok", "Error"))
+				MsgTxt.AppendLine($"{NomDB}" & vbTab & $"{StDB(NomDB).FchHrsExe:dd/MM/yyy hh:mm:ss}" & vbTab & IIf(StDB(NomDB).St, "Ok", "Error") & vbTab & IIf(StDB(NomDB).StZip, "Ok", "Error") & vbTab & IIf(StDB(NomDB).StCopA, "Ok", "Error"))
 				
-				If Not StDB(off).St Then
-					MsgTxt.AppendLine($"Error Respaldo: {StDB(off).Err}" )
+				If Not StDB(NomDB).St Then
+					MsgTxt.AppendLine($"Error Respaldo: {StDB(NomDB).Err}" )
 				End If
 
-				If Not StDB(off).StCopA Then
-					MsgTxt.AppendLine($"Error Copia: {StDB(off).ErrCopA}" )
+				If Not StDB(NomDB).StCopA Then
+					MsgTxt.AppendLine($"Error Copia: {StDB(NomDB).ErrCopA}" )
 				End If
 				
 				MsgWeb.AppendLine ("<TR>")
-                MsgWeb.AppendLine ($"<TD>{off}</TD><TD>{StDB(off).FchHrsExe:dd/MM/yyy hh:mm:ss}</TD><TD>{IIf(StDB(off).St, "<font color='Green'>Ok</font>", "<font color='Red'>Error</font>")}</TD><TD>{IIf(StDB(off).StZip, "<font color='Green'>Ok</font>", "<font color='Red'>Error</font>")}</TD><TD>{IIf(StDB(off).StCopA, "<font color='Green'>Ok</font>", "<font color='Red'>Error</font>")}</TD>")
+                MsgWeb.AppendLine ($"<TD>{NomDB}</TD><TD>{StDB(NomDB).FchHrsExe:dd/MM/yyy hh:mm:ss}</TD><TD>{IIf(StDB(NomDB).St, "<font color='Green'>Ok</font>", "<font color='Red'>Error</font>")}</TD><TD>{IIf(StDB(NomDB).StZip, "<font color='Green'>Ok</font>", "<font color='Red'>Error</font>")}</TD><TD>{IIf(StDB(NomDB).StCopA, "<font color='Green'>Ok</font>", "<font color='Red'>Error</font>")}</TD>")
 				MsgWeb.AppendLine ("</TR>")
 				
-				If Not StDB(off).St Then
+				If Not StDB(NomDB).St Then
 					MsgWeb.AppendLine ("<TR>")
-                    MsgWeb.AppendLine ($"<TD COLSPAN=5>Error Respaldo: <font color='red'>{StDB(off).Err}</font></TD>")
+                    MsgWeb.AppendLine ($"<TD COLSPAN=5>Error Respaldo: <font color='red'>{StDB(NomDB).Err}</font></TD>")
                     MsgWeb.AppendLine ("</TR>")
 				End If
 				
-				If Not StDB(off).StCopA Then
+				If Not StDB(NomDB).StCopA Then
 					MsgWeb.AppendLine ("<TR>")
-                    MsgWeb.AppendLine ($"<TD COLSPAN=5>Error Copia: <font color='red'>{StDB(off).ErrCopA}</font></TD>")
+                    MsgWeb.AppendLine ($"<TD COLSPAN=5>Error Copia: <font color='red'>{StDB(NomDB).ErrCopA}</font></TD>")
                     MsgWeb.AppendLine ("</TR>")
 				End If
 				
