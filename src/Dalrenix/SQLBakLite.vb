@@ -268,7 +268,7 @@ Public Class SQLBakLite
 		Scr_Mdo
 	End Sub
 	
-	Private Sub ChkEsZipBak_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles chkEsCompBak.CheckedChanged
+	Private Sub ChkEsCompBak_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles chkEsCompBak.CheckedChanged
 		_EsCompBak = chkEsCompBak.Checked :   _Cfg.EsComp = _EsCompBak
 		Scr_Mdo
 	End Sub
@@ -360,7 +360,7 @@ Public Class SQLBakLite
 		Dim Pf As String
 		Dim NomArchBk As String
 		Dim NomArchDst As String
-		Dim FchFmt As String = ""
+		Dim NomSinExt As String = ""
 		Dim PtoPos As Integer
 		Dim NomMet As String = MethodBase.GetCurrentMethod.Name
 		
@@ -390,27 +390,27 @@ Public Class SQLBakLite
 			If Not _EsAnxFchNom Then
 				
 				If PtoPos <> -1 Then
-					FchFmt = NomArchBk.Substring(0,NomArchBk.LastIndexOf("."))
+					NomSinExt = NomArchBk.Substring(0,NomArchBk.LastIndexOf("."))
 				Else
-					FchFmt = NomArchBk
+					NomSinExt = NomArchBk
 				End If
 				
-				PtoPos = FchFmt.LastIndexOf(".")
+				PtoPos = NomSinExt.LastIndexOf(".")
 				
-				If PtoPos <> -1 Then FchFmt = FchFmt.Substring(0, FchFmt.LastIndexOf("."))
+				If PtoPos <> -1 Then NomSinExt = NomSinExt.Substring(0, NomSinExt.LastIndexOf("."))
 				
-				FchFmt = My.Computer.FileSystem.GetName(FchFmt)
+				NomSinExt = My.Computer.FileSystem.GetName(NomSinExt)
 				
 			Else
 				PtoPos = NomArchBk.LastIndexOf(".")
-				If PtoPos > 0 Then FchFmt = NomArchBk.Substring(0, PtoPos)
-				FchFmt = My.Computer.FileSystem.GetName(FchFmt)
+				If PtoPos > 0 Then NomSinExt = NomArchBk.Substring(0, PtoPos)
+				NomSinExt = My.Computer.FileSystem.GetName(NomSinExt)
 				
 				' With a date "Ventas.zip" becomes "Ventas.<yyyyMMdd-HHmm>.zip".
-				FchFmt = String.Format("{0}.{1:yyyyMMdd-HHmm}", FchFmt, Now)
+				NomSinExt = String.Format("{0}.{1:yyyyMMdd-HHmm}", NomSinExt, Now)
 			End If
 			
-			NomArchDst = Path.Combine(PthDst, $"{FchFmt}{Pf}")
+			NomArchDst = Path.Combine(PthDst, $"{NomSinExt}{Pf}")
 			
 			SyncLock Me
 				
@@ -445,26 +445,26 @@ Public Class SQLBakLite
 		Dim Pf As String = ""
 		
 		Try
-			Dim FchFmt As String
+			Dim PthOri As String
 			Dim PtoPos As Integer
-			Dim NomArchCmprd As String
+			Dim NomArch As String
 			
 			
-			NomArchCmprd = My.Computer.FileSystem.GetName(NomArchCompd)
+			NomArch = My.Computer.FileSystem.GetName(NomArchCompd)
 			
-			PtoPos = NomArchCmprd.LastIndexOf(".")
+			PtoPos = NomArch.LastIndexOf(".")
 			
-			If PtoPos > 0 Then Pf = NomArchCmprd.Substring(PtoPos)
+			If PtoPos > 0 Then Pf = NomArch.Substring(PtoPos)
 			
 			' Source folder is the parent of the configured backup path, not of NomArchCompd.
-			FchFmt = My.Computer.FileSystem.GetParentPath(_NomArchBak)
+			PthOri = My.Computer.FileSystem.GetParentPath(_NomArchBak)
 			
 			' Builds a pattern that also matches multi-volume archives: "Ventas.rar" gives
 			' "Ventas*.rar", matching "Ventas.part1.rar", "Ventas.part2.rar". With no extension Pf
 			' is empty, IndexOf returns 0 and the pattern becomes "*".
-			Dim WildCard As String = NomArchCmprd.Substring(0 , NomArchCmprd.IndexOf(Pf)) & "*" & Pf
+			Dim WildCard As String = NomArch.Substring(0 , NomArch.IndexOf(Pf)) & "*" & Pf
 			
-			CopAll(FchFmt , _FldrCopA, WildCard, Ierr:=Ierr)
+			CopAll(PthOri , _FldrCopA, WildCard, Ierr:=Ierr)
 			
 		Catch ex As Exception
 			
