@@ -171,14 +171,12 @@ Public Class SQLBakLite
 	Private Sub BakUpDBCmd (NomDB As String, ByRef NomArchBak As String,ByRef EsBakOk As Boolean, ByRef IErr As String)
 		
 		Dim EsWinAut As Boolean = False, EsSrvExpress As Boolean, EsSrvStandard As Boolean
-		Dim Msg, NomSrv As String
+		Dim Msg As String
 		Dim SqlCmd As String
 		Dim VerSQLServer As Integer
 		Dim NomMet As String = MethodBase.GetCurrentMethod.Name
 		
 		Msg = $"Iniciando respaldo de {NomDB}"
-		
-		NomSrv = _NomSrv
 		
 		WriteToEventLog(Msg)
 		
@@ -188,7 +186,7 @@ Public Class SQLBakLite
 			
 			Cursor = Cursors.WaitCursor
 			
-			Using Cnx As New SqlConnection(CnxStr_Obt(EsWinAut, NomSrv, NomDB, _NomUsrDB, _PswDB))
+			Using Cnx As New SqlConnection(CnxStr_Obt(EsWinAut, _NomSrv, NomDB, _NomUsrDB, _PswDB))
 				
 				' These three helpers only query while the connection is closed, opening and
 				' closing it themselves; they must run before Cnx.Open below or they return 0 or
@@ -358,7 +356,6 @@ Public Class SQLBakLite
 	Private Sub CopBakA (NomArchOri As String, PthDst As String, ByRef Ierr As String)
 		
 		Dim Pf As String
-		Dim NomArchBk As String
 		Dim NomArchDst As String
 		Dim NomSinExt As String = ""
 		Dim PtoPos As Integer
@@ -374,13 +371,11 @@ Public Class SQLBakLite
 			
 			Ierr = ""
 			
-			NomArchBk = NomArchOri
-			
 			' Pf keeps the last extension, e.g. ".zip" from "D:\Bak\Ventas.zip".
-			PtoPos = NomArchBk.LastIndexOf(".")
+			PtoPos = NomArchOri.LastIndexOf(".")
 			
 			If PtoPos > -1 Then
-				Pf = NomArchBk.Substring(PtoPos)
+				Pf = NomArchOri.Substring(PtoPos)
 			Else
 				Pf = ""
 			End If
@@ -390,9 +385,9 @@ Public Class SQLBakLite
 			If Not _EsAnxFchNom Then
 				
 				If PtoPos <> -1 Then
-					NomSinExt = NomArchBk.Substring(0,NomArchBk.LastIndexOf("."))
+					NomSinExt = NomArchOri.Substring(0,NomArchOri.LastIndexOf("."))
 				Else
-					NomSinExt = NomArchBk
+					NomSinExt = NomArchOri
 				End If
 				
 				PtoPos = NomSinExt.LastIndexOf(".")
@@ -402,8 +397,8 @@ Public Class SQLBakLite
 				NomSinExt = My.Computer.FileSystem.GetName(NomSinExt)
 				
 			Else
-				PtoPos = NomArchBk.LastIndexOf(".")
-				If PtoPos > 0 Then NomSinExt = NomArchBk.Substring(0, PtoPos)
+				PtoPos = NomArchOri.LastIndexOf(".")
+				If PtoPos > 0 Then NomSinExt = NomArchOri.Substring(0, PtoPos)
 				NomSinExt = My.Computer.FileSystem.GetName(NomSinExt)
 				
 				' With a date "Ventas.zip" becomes "Ventas.<yyyyMMdd-HHmm>.zip".
@@ -415,7 +410,7 @@ Public Class SQLBakLite
 			SyncLock Me
 				
 				' True overwrites an existing file of the same name in PthDst.
-				File.Copy(NomArchBk, NomArchDst, True)
+				File.Copy(NomArchOri, NomArchDst, True)
 				
 				My.Application.DoEvents()
 				
@@ -823,7 +818,7 @@ Public Class SQLBakLite
 
 	Private Sub RarBak (NomArchBak As String, ByRef NomArchRARd As String, ByRef EsOk As Boolean , RutWinRAR As String , Optional PmtWinRAR As String = "a -ep")
 
-		Dim NomArchRAR As String, Pth As String, NomArch As String, NomSinExt As String, Comando As String, Pmt As String
+		Dim NomArchRAR As String, Pth As String, NomSinExt As String, Comando As String
 		Dim PtoPos As Long
 		Dim NomMet As String = MethodBase.GetCurrentMethod.Name
 		
@@ -838,10 +833,9 @@ Public Class SQLBakLite
 
 		Try
 
-			NomArch = NomArchBak
-			Pth = My.Computer.FileSystem.GetParentPath(NomArch)
+			Pth = My.Computer.FileSystem.GetParentPath(NomArchBak)
 
-			NomSinExt = My.Computer.FileSystem.GetName(NomArch)
+			NomSinExt = My.Computer.FileSystem.GetName(NomArchBak)
 			
 			PtoPos = NomSinExt.LastIndexOf(".")
 			
@@ -849,11 +843,9 @@ Public Class SQLBakLite
 			
 			NomArchRAR =  My.Computer.FileSystem.CombinePath(Pth, $"{NomSinExt}.rar")
 			
-			Pmt = PmtWinRAR
-			
 			' Quotes keep paths with spaces as single arguments, e.g. a -ep "D:\Bak\Ventas.rar"
 			' "D:\Bak\Ventas.bak".
-			Comando = $"{Pmt} ""{NomArchRAR}"" ""{NomArch}"""
+			Comando = $"{PmtWinRAR} ""{NomArchRAR}"" ""{NomArchBak}"""
 			
 			' Blocks until the archiver exits so the .rar exists before the delete and copy steps;
 			' an exit code other than 0 is an error, as when WinRAR cannot run.
@@ -894,9 +886,7 @@ Public Class SQLBakLite
 
 		' A missing key makes OpenSubKey return Nothing and GetValue throw; Load catches that. A
 		' missing value returns VlrOms, "" by default.
-		Dim RegKey As String = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(wpyReg_SectionKey).GetValue(ValueKey, VlrOms).ToString.Trim
-		
-		Return RegKey
+		Return Microsoft.Win32.Registry.LocalMachine.OpenSubKey(wpyReg_SectionKey).GetValue(ValueKey, VlrOms).ToString.Trim
 		
 	End Function
 	
@@ -1038,20 +1028,18 @@ Public Class SQLBakLite
 	Private Sub ZipBak (NomArchBak As String, ByRef NomArchZipd As String, ByRef Ierr As Exception)
 		
 		Dim NomArch As String, NomArchZip As String, Pth As String
-		Dim PosPto As Long
+		Dim PosPto As Integer
 		Dim NomMet As String = MethodBase.GetCurrentMethod.Name
 		
 		Ierr = Nothing
 	
 		Try
 			
-			Pth = NomArchBak
-			
-			Pth = My.Computer.FileSystem.GetParentPath(Pth)
+			Pth = My.Computer.FileSystem.GetParentPath(NomArchBak)
 			
 			NomArch = My.Computer.FileSystem.GetName(NomArchBak)
 			
-			PosPto = CLng(NomArch.LastIndexOf("."))
+			PosPto = NomArch.LastIndexOf(".")
 			
 			' "Ventas.bak" becomes "Ventas.zip" in the same folder; the entry holds only the file
 			' name, no folder.
@@ -1260,15 +1248,12 @@ Public Class SQLBakLite
 
 		Dim Smtp As New Net.Mail.SmtpClient(MailSMTP)
 
-		Dim User As String = MailUsr
-		Dim Pass As String = MailPsw
-
 		Try
 			' Submission port with STARTTLS: SmtpClient cannot speak implicit TLS (465).
 			Smtp.Port = 587
 			Smtp.EnableSsl = True
 			
-			Smtp.Credentials = New System.Net.NetworkCredential(User, Pass)
+			Smtp.Credentials = New System.Net.NetworkCredential(MailUsr, MailPsw)
 
 			Smtp.Send(Msg)
 
@@ -1308,8 +1293,6 @@ Public Class SQLBakLite
 			
 			St_Set("Enviando correo de notificación")
 			
-			Dim Para As String = _NtfA
-				
 			MsgTxt.AppendLine( "Este es un correo automático de notificación de los respaldos de Lattice." & vbNewLine) 
                
  			MsgTxt.AppendLine ("BD" & vbTab &  "Fecha" & vbTab & "Respaldo" & vbTab & "Zip" & vbTab & "Copia")
@@ -1356,7 +1339,7 @@ Public Class SQLBakLite
 			
 			' Both views are sent; the table is the HTML body and the tab-separated text the plain
 			' one.
-			SendEmail(_MailSMTP, _MailUsr, _MailPsw, "avisos@correo.example", Para, "Notificación de Respaldo Lattice", MsgTxt.ToString, MsgWeb.ToString,,, Net.Mail.MailPriority.Normal, True)	
+			SendEmail(_MailSMTP, _MailUsr, _MailPsw, "avisos@correo.example", _NtfA, "Notificación de Respaldo Lattice", MsgTxt.ToString, MsgWeb.ToString,,, Net.Mail.MailPriority.Normal, True)	
 		
 		Catch ex As Exception
 			
@@ -1378,14 +1361,12 @@ Public Class SQLBakLite
 		
 		St_Set("Enviando correo de notificación")
 		
-		Dim Para As String = _NtfA
-		
 		MsgTxt.AppendFormat("Correo de Prueba desde {0}", _NomSrv)
 		MsgWeb.AppendFormat("Correo de Prueba desde <STRONG>{0}</STRONG>", _NomSrv)
 		
 		Try
 		
-		SendEmail(_MailSMTP, _MailUsr, _MailPsw, "soporte@correo.example", Para, "Prueba de Notificación de Respaldo Lattice", MsgTxt.ToString, MsgWeb.ToString,,, Net.Mail.MailPriority.Normal, True)
+		SendEmail(_MailSMTP, _MailUsr, _MailPsw, "soporte@correo.example", _NtfA, "Prueba de Notificación de Respaldo Lattice", MsgTxt.ToString, MsgWeb.ToString,,, Net.Mail.MailPriority.Normal, True)
 		
 		St_Set("Correo de prueba enviado")
 		
