@@ -17,8 +17,7 @@ Public Class SQLBakLite
 #Region "Enum"
 	
 	''' <summary>
-	''' SQL must keep value 0; Exe_Bak and Exe_BakDbAdc compare _FmtComp with 0 to tell "no archive"
-	''' from Zip or RAR.
+	''' SQL keeps the .bak as it is, with no archive; Zip and RAR compress it.
 	''' </summary>
 	Public Enum FmtComp
 		SQL
@@ -200,7 +199,7 @@ Public Class SQLBakLite
 				' the file, and STATS = 10 reports progress every ten percent.
 				SqlCmd =  _
 					String.Format("BACKUP DATABASE [{0}]" & vbTab & "TO  DISK = N'{1}' WITH   NOFORMAT, " &  _
-					IIf(VerSQLServer >= 2008 And False And (Not EsSrvExpress Or Not EsSrvStandard), "  COMPRESSION,  ", "") &  _
+					IIf(VerSQLServer >= VerSQL.SQL2008 And False And (Not EsSrvExpress Or Not EsSrvStandard), "  COMPRESSION,  ", "") &  _
 					"  INIT,   " &  _
 					"  NAME = N'{2}-Full Database Backup', " &  _
 					"  SKIP,  " &  _
@@ -538,7 +537,7 @@ Public Class SQLBakLite
 			
 			' With the SQL format NomArchCompd is the .bak itself, so the .bak is only deleted
 			' when a Zip or RAR archive was produced.
-			If _EsBrrBak And EsBakOk And EsCompBak And _FmtComp <> 0 Then
+			If _EsBrrBak And EsBakOk And EsCompBak And _FmtComp <> FmtComp.SQL Then
 				Exe_BrrBak(NomArchBak, EsBrrOk)
 			End If
 			
@@ -651,7 +650,7 @@ Public Class SQLBakLite
 					EsCopAOk = IErrCopA = ""
 				End If
 				
-				If _EsBrrBak And EsBakOk And EsCompBak And _FmtComp <> 0 Then
+				If _EsBrrBak And EsBakOk And EsCompBak And _FmtComp <> FmtComp.SQL Then
 					Exe_BrrBak(NomArchBak, EsBrrOk)
 				End If
 				
@@ -981,19 +980,19 @@ Public Class SQLBakLite
 		Select Case NumVer
 				Case 8
 					_VerSQL = VerSQL.SQL2000
-					Return 2000
+					Return VerSQL.SQL2000
 				Case 9
 					_VerSQL = VerSQL.SQL2005
-					Return 2005
+					Return VerSQL.SQL2005
 				Case 10
 					_VerSQL = VerSQL.SQL2008
-					Return 2008
+					Return VerSQL.SQL2008
 				Case 11
 					_VerSQL = VerSQL.SQL2012
-					Return 2012
+					Return VerSQL.SQL2012
 				Case else
 					_VerSQL = VerSQL.NA
-					Return 0
+					Return VerSQL.NA
 			End Select
 	End Function
 	
