@@ -2,8 +2,6 @@ using System;
 using Microsoft.VisualBasic.CompilerServices;
 using System.Reflection;
 using System.Xml;
-using System.Runtime.CompilerServices;
-using System.Runtime.InteropServices;
 using TaskScheduler;
 namespace Dalrenix
 {
@@ -413,7 +411,6 @@ namespace Dalrenix
 
         public ScheduledTask()
         {
-            return;
         }
 
         #endregion
@@ -494,7 +491,7 @@ namespace Dalrenix
 			ITaskService taskService = new TaskSchedulerClass();
 			// Passing Missing.Value for all four arguments connects to the local computer under
 			// the current user's credentials.
-			taskService.Connect(RuntimeHelpers.GetObjectValue(Missing.Value), RuntimeHelpers.GetObjectValue(Missing.Value), RuntimeHelpers.GetObjectValue(Missing.Value), RuntimeHelpers.GetObjectValue(Missing.Value));
+			taskService.Connect(Missing.Value, Missing.Value, Missing.Value, Missing.Value);
 			return taskService;
 		}
 
@@ -523,7 +520,6 @@ namespace Dalrenix
 		/// <returns></returns>
 		public static bool CreateUpdateTask(ScheduledTask scheduledTask)
 		{
-			bool retVal;
 			try {
 				// NewTask takes a flag word and is given 0. The definition is built in memory and
 				// is only stored by the RegisterTaskDefinition call below.
@@ -589,18 +585,14 @@ namespace Dalrenix
                 // type is TASK_LOGON_NONE, so DomainUser only reaches the task as its Author and
                 // DomainPassword is never sent.
                 TaskService().GetFolder(scheduledTask.FolderLocation).RegisterTaskDefinition(scheduledTask.Name, newTask, (int)Enums.CreateType.CreateOrUpdate, null, null, _TASK_LOGON_TYPE.TASK_LOGON_NONE, null);
-                retVal = true;
+                return true;
 			}
-			catch (Exception exc) {
+			catch (Exception) {
 				// Any exception is swallowed, including a failed connect, a missing folder, a null
-				// Trigger or Action, or a rejected registration. It is recorded and cleared
-				// through the Visual Basic error state, and the method returns false instead of
-				// throwing.
-				ProjectData.SetProjectError(exc);
-				retVal = false;
-				ProjectData.ClearProjectError();
+				// Trigger or Action, or a rejected registration, and the method returns false
+				// instead of throwing.
+				return false;
 			}
-			return retVal;
 		}
 
 		/// <summary>
@@ -611,18 +603,14 @@ namespace Dalrenix
 		/// <returns></returns>
 		public static bool DeleteTask(string taskFolderPath, string taskName)
 		{
-			bool retVal;
 			try {
 				// The second argument is a flag word and is passed as 0.
 				TaskService().GetFolder(taskFolderPath).DeleteTask(taskName, 0);
-				retVal = true;
+				return true;
 			}
-			catch (Exception exc) {
-				ProjectData.SetProjectError(exc);
-				retVal = false;
-				ProjectData.ClearProjectError();
+			catch (Exception) {
+				return false;
 			}
-			return retVal;
 		}
     }
 
